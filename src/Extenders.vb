@@ -1,0 +1,45 @@
+Public NotInheritable Class Extenders
+    Private Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Same as the overload below, then names the table.
+    ''' </summary>
+    Public Shared Function ToDataTable(Of T)(ByVal collection As IEnumerable(Of T), ByVal tableName As String) As DataTable
+        Dim dt As DataTable = ToDataTable(collection)
+        dt.TableName = tableName
+        Return dt
+    End Function
+
+    ''' <summary>
+    ''' Makes one column per public property of T, typed as that property. A Nullable(Of ...)
+    ''' property type makes Columns.Add throw, because this happens outside the Try.
+    ''' </summary>
+    Public Shared Function ToDataTable(Of T)(ByVal tmpIEcollection As IEnumerable(Of T)) As DataTable
+        Dim tbl As New DataTable()
+        Dim props As System.Reflection.PropertyInfo() = GetType(T).GetProperties()
+
+        For Each item As System.Reflection.PropertyInfo In props
+            tbl.Columns.Add(item.Name, item.PropertyType)
+        Next
+
+        Try
+            For Each item As T In tmpIEcollection
+                Dim row As DataRow = tbl.NewRow()
+
+                row.BeginEdit()
+
+                For Each prop As System.Reflection.PropertyInfo In props
+                    row(prop.Name) = prop.GetValue(item, Nothing)
+                Next
+
+                row.EndEdit()
+                tbl.Rows.Add(row)
+            Next
+        Catch
+        End Try
+
+        Return tbl
+    End Function
+
+End Class
