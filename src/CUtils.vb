@@ -585,7 +585,7 @@ Public Class CUtils
         i = StartRowIdx
 
         For j = StartRowIdx To dt.Rows.Count - 1
-
+            If i > dt.Rows.Count - 1 Then Exit For
             GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2)
             SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
@@ -641,9 +641,9 @@ Public Class CUtils
         i = StartRowIdx
 
         ' j only bounds the number of iterations. The row actually read is i, which jumps two rows
-        ' after an MSB/LSB pair.
+        ' after an MSB/LSB pair, so the walk ends once i passes the last row.
         For j = StartRowIdx To dt.Rows.Count - 1
-
+            If i > dt.Rows.Count - 1 Then Exit For
             GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2)
             SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
