@@ -1,6 +1,6 @@
 Option Strict Off
 
-Module globals
+Public Module globals
 
   ''' <summary>
   ''' One shared log manager; the trace window pushes its display order to it.
