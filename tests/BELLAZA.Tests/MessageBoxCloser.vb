@@ -4,13 +4,15 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Test helper: while it lives, a Windows Forms timer closes every message box that opens on the
-''' test's thread and keeps its texts, so a test can run code that shows one.
+''' test's thread and keeps its texts, so a test can run code that shows one. Every other open
+''' form is handed to OtherForm, where a test answers its dialog.
 ''' </summary>
 Public Class MessageBoxCloser
     Implements IDisposable
 
     Private WithEvents m_Timer As New Timer With {.Interval = 50}
     Public ReadOnly Texts As New List(Of String)
+    Public OtherForm As Action(Of Form)
 
     Public Sub New()
         m_Timer.Start()
@@ -22,6 +24,8 @@ Public Class MessageBoxCloser
                 Dim strings = frm.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String))
                 Texts.Add(frm.Text & "|" & String.Join("|", strings.Select(Function(f) CStr(f.GetValue(frm)))))
                 frm.Close()
+            ElseIf OtherForm IsNot Nothing Then
+                OtherForm(frm)
             End If
         Next
     End Sub
