@@ -220,7 +220,7 @@ Public Class CUtils
             ' Offsets are parsed as 16-bit hex. The first Offset that fails to parse ends the
             ' search, so rows below it are never matched.
             Try
-                RowAddr = Convert.ToInt16(RowStart, 16)
+                RowAddr = Convert.ToUInt16(RowStart, 16)
             Catch ex As Exception
 
                 Exit For
@@ -265,7 +265,7 @@ Public Class CUtils
             myrow = Table.Rows(RowIdx)
             RowIdx = RowIdx + 1
             NextRowIdx = RowIdx
-            StartAddr = Convert.ToInt16(myrow("Offset").ToString, 16)
+            StartAddr = Convert.ToUInt16(myrow("Offset").ToString, 16)
             SizeValue = myrow("Size")
             Format = myrow("Format").ToString
             Position = myrow("Pos").ToString
@@ -2049,14 +2049,12 @@ Public Class CUtils
         Dim tempFileSize As Double
         Dim tempFileSizeString As String
 
-        Dim myArr() As Char = {"0"c, "."c}
-
         If fileSize < sizeOfKB Then
             tempFileSize = ConvertBytes(fileSize, convTo.B)
             If tempFileSize = -1 Then
                 Return Nothing
             Else
-                tempFileSizeString = Format(fileSize, "Standard").TrimEnd(myArr)
+                tempFileSizeString = Format(fileSize, "N0")
                 Return Math.Round(tempFileSize) & " bytes (" & tempFileSizeString & " bytes)"
             End If
         ElseIf fileSize >= sizeOfKB And fileSize < sizeOfMB Then
@@ -2064,7 +2062,7 @@ Public Class CUtils
             If tempFileSize = -1 Then
                 Return Nothing
             Else
-                tempFileSizeString = Format(fileSize, "Standard").TrimEnd(myArr)
+                tempFileSizeString = Format(fileSize, "N0")
                 Return Math.Round(tempFileSize) & " KB (" & tempFileSizeString & " bytes)"
             End If
         ElseIf fileSize >= sizeOfMB And fileSize < sizeOfGB Then
@@ -2072,7 +2070,7 @@ Public Class CUtils
             If tempFileSize = -1 Then
                 Return Nothing
             Else
-                tempFileSizeString = Format(fileSize, "Standard").TrimEnd(myArr)
+                tempFileSizeString = Format(fileSize, "N0")
                 Return Math.Round(tempFileSize, 1) & " MB (" & tempFileSizeString & " bytes)"
             End If
         ElseIf fileSize >= sizeOfGB And fileSize < sizeOfTB Then
@@ -2080,7 +2078,7 @@ Public Class CUtils
             If tempFileSize = -1 Then
                 Return Nothing
             Else
-                tempFileSizeString = Format(fileSize, "Standard").TrimEnd(myArr)
+                tempFileSizeString = Format(fileSize, "N0")
                 Return Math.Round(tempFileSize, 1) & " GB (" & tempFileSizeString & " bytes)"
             End If
         ElseIf fileSize >= sizeOfTB And fileSize < sizeofPB Then
@@ -2088,7 +2086,7 @@ Public Class CUtils
             If tempFileSize = -1 Then
                 Return Nothing
             Else
-                tempFileSizeString = Format(fileSize, "Standard").TrimEnd(myArr)
+                tempFileSizeString = Format(fileSize, "N0")
                 Return Math.Round(tempFileSize, 1) & " TB (" & tempFileSizeString & " bytes)"
             End If
         Else

@@ -122,6 +122,7 @@ Public Class ConversionTests
         Assert.Equal("12345678", CUtils.ConvertMBUS_ByteToSN({0, 0, 0, 0, &H78, &H56, &H34, &H12}))
 
         Assert.Equal("512 bytes (512 bytes)", CUtils.ConvertSize(512))
+        Assert.Equal("1000 bytes (1,000 bytes)", CUtils.ConvertSize(1000))
         Assert.Equal("2 KB (1,536 bytes)", CUtils.ConvertSize(1536))
         Assert.Equal("1.5 MB (1,572,864 bytes)", CUtils.ConvertSize(1572864))
         Assert.Null(CUtils.ConvertSize(1125899906842624))

@@ -113,5 +113,14 @@ Public Class MemoryMapTests
         Assert.Equal({5US, 1US}, {addr, size})
         Assert.Equal({"BYTE", "", "LSB"}, {format, range, pos})
         Assert.False(CUtils.GetInfoFromDataTable(dt, "low", addr, size, format, range, pos))
+
+        Dim packet As Byte() = Nothing
+        dt.Rows.Add("8000", "2", "INT", "", "0x5678", "Top")
+        Using closer As New MessageBoxCloser()
+            Assert.True(CUtils.MemMap_SearchAddrRow(dt, &H8000, row))
+            Assert.Equal(6, row)
+            Assert.True(CUtils.GetPacketDataFromTable2(dt, "Top", 2, packet))
+            Assert.Equal({&H78, &H56}, packet)
+        End Using
     End Sub
 End Class
