@@ -36,12 +36,14 @@ Public Class dlgSelectreadingPeriod
 
     ''' <summary>
     ''' The period is built on every close, Cancel included, so callers should check DialogResult
-    ''' before using GetSelectedPeriod.
+    ''' before using GetSelectedPeriod. OK on more than 365 days shows the error and keeps the
+    ''' dialog open.
     ''' </summary>
     Private Sub dtpFromToCloseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         m_ReadingPeriod = New CReadingPeriod(Me.dtpFrom.Value, Me.dtpTo.Value)
         If (m_ReadingPeriod.NumOfDays > 365) Then
             MessageBox.Show("Impossibile selezionare un periodo maggiore di un anno!", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If Me.DialogResult = System.Windows.Forms.DialogResult.OK Then e.Cancel = True
         End If
     End Sub
 
