@@ -229,8 +229,12 @@ Public Class frmTraceLog
       Me.SaveFileDialog1.DefaultExt = "*.rtf"
       Me.SaveFileDialog1.Filter = "File Log (*.rtf)|*.rtf|All files (*.*)|*.*"
       strLogFileName = System.IO.Path.Combine(strAppPath, "TraceLog_" & Now.ToString & ".rtf")
-      Me.SaveFileDialog1.ShowDialog()
-      strLogFileName = Me.SaveFileDialog1.FileName
+      ' A cancelled dialog gives a blank name, whatever file an earlier save chose.
+      If Me.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+        strLogFileName = Me.SaveFileDialog1.FileName
+      Else
+        strLogFileName = ""
+      End If
       ' An existing file at the chosen path is deleted first.
       If System.IO.File.Exists(strLogFileName) Then
         System.IO.File.Delete(strLogFileName)

@@ -140,6 +140,11 @@ Public Class TraceLogTests
             Assert.Contains("success!", closer.Texts.Last())
             Assert.StartsWith("{\rtf", File.ReadAllText(filename))
             Assert.Contains("saved line", File.ReadAllText(filename))
+
+            answer = ""
+            Assert.False(m_Window.SaveLstLogFile())
+            Assert.Contains("Filename is invalid", closer.Texts.Last())
+            Assert.Contains("saved line", File.ReadAllText(filename))
         End Using
 
         Dim lowLevel As ToolStripItem = Button("tsbShowLowLevelTrace")
