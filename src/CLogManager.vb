@@ -23,6 +23,7 @@ Public Class CLogManager
     Private m_LogFilename As String = ""    ' name of logfile
     Private m_EnableLogging As Boolean = False
     Private m_OnFileWriteLock As New Object
+    Private m_boTracingFileError As Boolean = False
 
     Public Enum e_MESSAGE_LEVEL
         LOW_LEVEL = 1
@@ -206,8 +207,12 @@ Public Class CLogManager
 
         Catch ex As Exception
             ' TraceException calls back into TraceLogMessage while m_OnFileWriteLock is still
-            ' held. This works because SyncLock is reentrant on the same thread.
+            ' held. This works because SyncLock is reentrant on the same thread. The file's
+            ' failure is traced once: when the file fails again inside that trace, it is not.
+            If m_boTracingFileError Then Return
+            m_boTracingFileError = True
             TraceException(ex, False)
+            m_boTracingFileError = False
         End Try
     End Sub
     ''' <summary>

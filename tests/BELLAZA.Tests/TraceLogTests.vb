@@ -175,6 +175,9 @@ Public Class TraceLogTests
             g_MODE_DEBUG = False
             g_CTraceLog.TraceLogMessage(Now, "COM1", "not in debug mode", Color.Black, False, Color.White, 0)
             g_MODE_DEBUG = True
+            Using New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.None)
+                g_CTraceLog.TraceLogMessage(Now, "COM1", "file locked", Color.Black, False, Color.White, 0)
+            End Using
             g_CTraceLog.SetLogFilename = Path.Combine(filename & ".missing", "x.log")
             g_CTraceLog.TraceLogMessage(Now, "COM1", "no folder", Color.Black, False, Color.White, 0)
         Finally
@@ -184,5 +187,6 @@ Public Class TraceLogTests
 
         Assert.Equal({"[ 2024/03/05 10.20.30.007][ COM1][ first]", "[ 2024/03/05 10.20.31.250][ COM2][ second]"}, File.ReadAllLines(filename))
         Assert.False(Directory.Exists(filename & ".missing"))
+        Assert.Single(Regex.Matches(WaitForLog("EXCEPTIO"), "\[ EXCEPTIO\]"))
     End Sub
 End Class
