@@ -586,7 +586,7 @@ Public Class CUtils
 
         For j = StartRowIdx To dt.Rows.Count - 1
             If i > dt.Rows.Count - 1 Then Exit For
-            GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2)
+            If GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2) = False Then Return False
             SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
             i = nextAddir
@@ -644,7 +644,7 @@ Public Class CUtils
         ' after an MSB/LSB pair, so the walk ends once i passes the last row.
         For j = StartRowIdx To dt.Rows.Count - 1
             If i > dt.Rows.Count - 1 Then Exit For
-            GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2)
+            If GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2) = False Then Return False
             SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
             i = nextAddir

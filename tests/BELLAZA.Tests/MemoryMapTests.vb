@@ -70,6 +70,10 @@ Public Class MemoryMapTests
 
         Assert.True(CUtils.GetPacketDataFromTable2(dt, "Count", 6, packet))
         Assert.Equal({&H34, &H12, 0, 0, &HC0, &H3F}, packet)
+
+        dt.Rows(4)("Value") = "fast"
+        Assert.False(CUtils.GetPacketDataFromTable(dt, 0, 100, packet))
+        Assert.False(CUtils.GetPacketDataFromTable2(dt, "Count", 6, packet))
     End Sub
 
     <Fact>
