@@ -13,7 +13,8 @@ Public NotInheritable Class Extenders
 
     ''' <summary>
     ''' Makes one column per public property of T, typed as that property. A Nullable(Of ...)
-    ''' property type makes Columns.Add throw, because this happens outside the Try.
+    ''' property type makes Columns.Add throw, because this happens outside the Try. A property
+    ''' holding Nothing gives DBNull, and any other failure while filling rows is thrown on.
     ''' </summary>
     Public Shared Function ToDataTable(Of T)(ByVal tmpIEcollection As IEnumerable(Of T)) As DataTable
         Dim tbl As New DataTable()
@@ -30,13 +31,14 @@ Public NotInheritable Class Extenders
                 row.BeginEdit()
 
                 For Each prop As System.Reflection.PropertyInfo In props
-                    row(prop.Name) = prop.GetValue(item, Nothing)
+                    row(prop.Name) = If(prop.GetValue(item, Nothing), DBNull.Value)
                 Next
 
                 row.EndEdit()
                 tbl.Rows.Add(row)
             Next
         Catch
+            Throw
         End Try
 
         Return tbl

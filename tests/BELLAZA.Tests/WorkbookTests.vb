@@ -46,6 +46,7 @@ Public Class WorkbookTests
         Assert.Equal(GetType(Integer), dt.Columns("Count").DataType)
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal(2, dt.Rows(1)("Count"))
+        Assert.ThrowsAny(Of Exception)(Function() Extenders.ToDataTable({"text"}))
     End Sub
 
     <Fact>
