@@ -117,8 +117,8 @@ Public Class frmTraceLog
 
     Try
       ' While panel logging is off, every pass turns low-level tracing off and empties the
-      ' display.
-      If CLogManager.m_LogOnPannel = False Then
+      ' display, on the UI thread.
+      If CLogManager.m_LogOnPannel = False AndAlso Not rtbTraceLog.InvokeRequired Then
         CLogManager.g_LowLevelEnableLog = False
         Me.rtbTraceLog.Clear()
       End If

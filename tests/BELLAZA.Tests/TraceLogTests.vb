@@ -54,6 +54,14 @@ Public Class TraceLogTests
     Public Sub ClosingTheWindowTurnsPanelAndLowLevelLoggingOff()
         Assert.True(CLogManager.m_LogOnPannel)
         Assert.True(CLogManager.g_LowLevelEnableLog)
+        LogBox.Text = "shown before"
+        Dim clearedOn As New List(Of Integer)
+        AddHandler LogBox.TextChanged, Sub() clearedOn.Add(Threading.Thread.CurrentThread.ManagedThreadId)
+        CLogManager.m_LogOnPannel = False
+        CUtils.waitTime(300)
+        Assert.Equal("", LogBox.Text)
+        Assert.False(CLogManager.g_LowLevelEnableLog)
+        Assert.All(clearedOn, Sub(id) Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, id))
 
         Assert.True(g_CTraceLog.CloseFormTraceLog(Nothing))
         Assert.False(CLogManager.m_LogOnPannel)
