@@ -67,7 +67,9 @@ Public Class CRegistry
     ''' follows the .NET type of value.
     ''' </summary>
     Public Shared Sub SetValue(ByVal registry As ERegistry, ByVal value As Object)
-        My.Computer.Registry.CurrentUser.CreateSubKey(MANUFACTURER_KEY).SetValue(REGISTRY_VALUES(registry), value)
+        Using key As RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(MANUFACTURER_KEY)
+            key.SetValue(REGISTRY_VALUES(registry), value)
+        End Using
     End Sub
 
     ''' <summary>
@@ -75,7 +77,9 @@ Public Class CRegistry
     ''' is missing.
     ''' </summary>
     Public Shared Function GetValue(ByVal registry As ERegistry) As Object
-        Return My.Computer.Registry.CurrentUser.CreateSubKey(MANUFACTURER_KEY).GetValue(REGISTRY_VALUES(registry))
+        Using key As RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(MANUFACTURER_KEY)
+            Return key.GetValue(REGISTRY_VALUES(registry))
+        End Using
     End Function
 
 End Class

@@ -189,8 +189,8 @@ Public Class CUtils
 
                         myrow("Value") = FloatValue.ToString
                         If IsNumeric(FloatValue.ToString) = False Then
+                            AsciiValue = ""
                             For k As Integer = 0 To 3
-                                AsciiValue = AsciiValue & "0x" & ByteIn32(k).ToString("X2") & " "
                                 AsciiValue = AsciiValue & "0x" & ByteIn32(k).ToString("X2") & " "
                                 myrow("Value") = "(" & AsciiValue & ") " & FloatValue.ToString
                             Next
@@ -1869,7 +1869,7 @@ Public Class CUtils
         Dim i As Integer
         Try
 
-            If len <> au8Data.Length Then
+            If len <> au8Data.Length AndAlso Debugger.IsAttached Then
                 Debugger.Break() ' Stop here in DEBUG !!!
             End If
             For i = start To au8Data.Length - 1
@@ -2128,7 +2128,8 @@ Public Class CUtils
     End Function
 
     ''' <summary>
-    ''' Every '%' must be followed by two hex digits or the call throws. "%25" turns back into '%'.
+    ''' Every '%' must be followed by two hex digits or the call throws. "%25" turns back into '%',
+    ''' last, so that a restored '%' starts no new escape.
     ''' </summary>
     Public Shared Function ExtendedAsciiPercentDecoding(ByVal stString As String) As String
         Dim i As Integer = 0
@@ -2147,8 +2148,9 @@ Public Class CUtils
         Next
         If Not IsNothing(stHex) Then
             For i = 0 To stHex.Count - 1
-                stString = stString.Replace("%" & stHex(i), stChars(i))
+                If stHex(i) <> "25" Then stString = stString.Replace("%" & stHex(i), stChars(i))
             Next
+            stString = stString.Replace("%25", "%")
         End If
         Return stString
     End Function
