@@ -223,15 +223,15 @@ Public Class CLogManager
         Dim logDecodeString As String = ""
         Dim utils As New CUtils()
         Dim messaggeDetails As String
-        Dim lenSrc As String
-        Dim lenDest As String
+        Dim strSrc As String
+        Dim strDest As String
         Dim sba_frame() As String = Nothing
         Dim ByteInterval As Integer = 32
         logDecodeString = "RF_FRAME: NA= " & MRFIframe(0).ToString("X2") & " Len= " & MRFIframe(1).ToString
         ' For each 16-bit field the higher-index byte is passed first.
-        lenSrc = " Src = 0x" & CUtils.ConvertBytesToUint16(MRFIframe(3), MRFIframe(2)).ToString("X4")
-        lenDest = " Dest = 0x" & CUtils.ConvertBytesToUint16(MRFIframe(5), MRFIframe(4)).ToString("X4")
-        logDecodeString &= lenSrc & lenDest
+        strSrc = " Src = 0x" & CUtils.ConvertBytesToUint16(MRFIframe(3), MRFIframe(2)).ToString("X4")
+        strDest = " Dest = 0x" & CUtils.ConvertBytesToUint16(MRFIframe(5), MRFIframe(4)).ToString("X4")
+        logDecodeString &= strSrc & strDest
 
         '--traccia i dettagli MRFI frame
         messaggeDetails = " - MRFI: (Mode = 0x" & MRFIframe(6).ToString("X2")

@@ -44,7 +44,7 @@ Public Class CUtils
         Dim LSB As Byte
         Dim myrow As DataRow
         Dim Format As String, Position As String, Label As String
-        Dim SizeValue As Integer, AsciiByte As String, AsciiValue As String = ""
+        Dim SizeValue As Integer, RowOffset As String, AsciiValue As String = ""
         Dim NumDec As Integer
 
         Try
@@ -62,8 +62,8 @@ Public Class CUtils
             For j = 0 To PacketSizeByte - 1
                 If i > dt.Rows.Count - 1 Then Exit For
                 myrow = dt.Rows(i)
-                AsciiByte = 0
-                AsciiByte = Convert.ToInt16(myrow("Offset").ToString, 16)
+                RowOffset = 0
+                RowOffset = Convert.ToInt16(myrow("Offset").ToString, 16)
                 Format = myrow("Format").ToString
                 Position = myrow("Pos").ToString
                 SizeValue = myrow("Size")
@@ -257,7 +257,7 @@ Public Class CUtils
         Dim FormatedValues() As String
         Dim Format As String, Position As String, Value As String
         Dim ByteValue As Byte
-        Dim ByteInUint16(1) As Byte
+        Dim ByteInFloat() As Byte
         Dim valueU16 As UInt16
         Dim MSB As Byte = &HFF
         Dim LSB As Byte = &HFF
@@ -447,11 +447,11 @@ Public Class CUtils
                         If IsNumeric(Value) Then
                             ' BitConverter order, little-endian on Windows, which matches the
                             ' FLOAT decoding in PopulateRawArrayIntoTable.
-                            ByteInUint16 = BitConverter.GetBytes(Convert.ToSingle(Value))
-                            DataPacket(0) = ByteInUint16(0)
-                            DataPacket(1) = ByteInUint16(1)
-                            DataPacket(2) = ByteInUint16(2)
-                            DataPacket(3) = ByteInUint16(3)
+                            ByteInFloat = BitConverter.GetBytes(Convert.ToSingle(Value))
+                            DataPacket(0) = ByteInFloat(0)
+                            DataPacket(1) = ByteInFloat(1)
+                            DataPacket(2) = ByteInFloat(2)
+                            DataPacket(3) = ByteInFloat(3)
                         Else
                             Return False
                         End If
@@ -559,12 +559,12 @@ Public Class CUtils
         Dim SizeCounter As Integer = 0
         Dim SizeByte As Integer
 
-        Dim nextAddir As Integer
+        Dim nextRowIdx As Integer
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
         Dim ByteSize As Integer
-        Dim FinalDataPacket2() As Byte = Nothing
+        Dim RowDataPacket() As Byte = Nothing
         Dim NotUsed As Integer
         Dim StartRowIdx As Integer
 
@@ -586,21 +586,21 @@ Public Class CUtils
 
         For j = StartRowIdx To dt.Rows.Count - 1
             If i > dt.Rows.Count - 1 Then Exit For
-            If GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2) = False Then Return False
+            If GetParamFromMemMapRow(dt, i, nextRowIdx, NotUsed, ByteSize, RowDataPacket) = False Then Return False
             SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
-            i = nextAddir
+            i = nextRowIdx
             If SizeByte > BlockSizeByte Then
                 Exit For
             Else
                 If IsNothing(DataPacket) Then
-                    ReDim Preserve DataPacket(FinalDataPacket2.GetUpperBound(0))
-                    DataPacket = FinalDataPacket2
+                    ReDim Preserve DataPacket(RowDataPacket.GetUpperBound(0))
+                    DataPacket = RowDataPacket
                 Else
                     Dim PrevSize As Integer = DataPacket.Length
-                    ReDim Preserve DataPacket(DataPacket.Length + FinalDataPacket2.Length - 1)
-                    For k = 0 To FinalDataPacket2.Length - 1
-                        DataPacket(PrevSize + k) = FinalDataPacket2(k)
+                    ReDim Preserve DataPacket(DataPacket.Length + RowDataPacket.Length - 1)
+                    For k = 0 To RowDataPacket.Length - 1
+                        DataPacket(PrevSize + k) = RowDataPacket(k)
                     Next
                 End If
             End If
@@ -622,12 +622,12 @@ Public Class CUtils
         Dim j As Integer
         Dim k As Integer
         Dim ByteSize As Integer
-        Dim FinalDataPacket2() As Byte = Nothing
+        Dim RowDataPacket() As Byte = Nothing
         Dim NotUsed As Integer
         Dim SizeCounter As Integer = 0
         Dim SizeByte As Integer
         Dim StartRowIdx As Integer
-        Dim nextAddir As Integer
+        Dim nextRowIdx As Integer
 
         If MemMap_SearchAddrRow(dt, u16ReadStartAddr, StartRowIdx) = False Then
             MessageBox.Show("The StartAddress is not part of the MemoryMap", "GetPacketDataFromTable")
@@ -644,23 +644,23 @@ Public Class CUtils
         ' after an MSB/LSB pair, so the walk ends once i passes the last row.
         For j = StartRowIdx To dt.Rows.Count - 1
             If i > dt.Rows.Count - 1 Then Exit For
-            If GetParamFromMemMapRow(dt, i, nextAddir, NotUsed, ByteSize, FinalDataPacket2) = False Then Return False
+            If GetParamFromMemMapRow(dt, i, nextRowIdx, NotUsed, ByteSize, RowDataPacket) = False Then Return False
             SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
-            i = nextAddir
+            i = nextRowIdx
             If SizeByte > BlockSizeByte Then
                 Exit For
             Else
                 ' The first row's array becomes DataPacket directly, and later rows are appended
                 ' after it.
                 If IsNothing(DataPacket) Then
-                    ReDim Preserve DataPacket(FinalDataPacket2.GetUpperBound(0))
-                    DataPacket = FinalDataPacket2
+                    ReDim Preserve DataPacket(RowDataPacket.GetUpperBound(0))
+                    DataPacket = RowDataPacket
                 Else
                     SizeCounter = DataPacket.Length
-                    ReDim Preserve DataPacket(DataPacket.Length + FinalDataPacket2.Length - 1)
-                    For k = 0 To FinalDataPacket2.Length - 1
-                        DataPacket(SizeCounter + k) = FinalDataPacket2(k)
+                    ReDim Preserve DataPacket(DataPacket.Length + RowDataPacket.Length - 1)
+                    For k = 0 To RowDataPacket.Length - 1
+                        DataPacket(SizeCounter + k) = RowDataPacket(k)
                     Next
                 End If
             End If

@@ -62,13 +62,13 @@ Public Class CWorkbook
         If GetAttributeValue(element, "Name") = worksheetName Then
           firstrow = False
           ' The worksheet's first child node must be an element that holds the Row elements.
-          For Each rows As XElement In CType(element.FirstNode, XElement).Elements
-            If rows.Name.LocalName.ToLower = "row" Then
+          For Each row As XElement In CType(element.FirstNode, XElement).Elements
+            If row.Name.LocalName.ToLower = "row" Then
               ' Header cells become column names, so two cells with the same text make Columns.Add
               ' throw.
               If firstrow = False Then
                 'la prima riga crea le colonne
-                For Each cell As XElement In rows.Elements
+                For Each cell As XElement In row.Elements
                   dt1.Columns.Add(cell.Value)
                 Next
                 firstrow = True
@@ -76,12 +76,12 @@ Public Class CWorkbook
                 'le righe successive si inseriscono nelle colonne già create
                 Dim NewRow As DataRow
                 NewRow = dt1.NewRow()
-                Dim alle As IEnumerable(Of XElement) = rows.Elements()
-                Dim numcel As Integer = alle.Count()
+                Dim cells As IEnumerable(Of XElement) = row.Elements()
+                Dim numcel As Integer = cells.Count()
                 ' Cells are placed by position, so a row with more cells than header columns
                 ' throws.
                 For i = 0 To numcel - 1
-                  NewRow(i) = alle(i).Value
+                  NewRow(i) = cells(i).Value
                 Next
                 dt1.Rows.Add(NewRow)
               End If

@@ -16,7 +16,7 @@ Public NotInheritable Class Extenders
     ''' property type makes Columns.Add throw, because this happens outside the Try. A property
     ''' holding Nothing gives DBNull, and any other failure while filling rows is thrown on.
     ''' </summary>
-    Public Shared Function ToDataTable(Of T)(ByVal tmpIEcollection As IEnumerable(Of T)) As DataTable
+    Public Shared Function ToDataTable(Of T)(ByVal collection As IEnumerable(Of T)) As DataTable
         Dim tbl As New DataTable()
         Dim props As System.Reflection.PropertyInfo() = GetType(T).GetProperties()
 
@@ -25,7 +25,7 @@ Public NotInheritable Class Extenders
         Next
 
         Try
-            For Each item As T In tmpIEcollection
+            For Each item As T In collection
                 Dim row As DataRow = tbl.NewRow()
 
                 row.BeginEdit()

@@ -39,7 +39,7 @@ Public Class dlgSelectreadingPeriod
     ''' before using GetSelectedPeriod. OK on more than 365 days shows the error and keeps the
     ''' dialog open.
     ''' </summary>
-    Private Sub dtpFromToCloseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub dlgSelectreadingPeriod_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         m_ReadingPeriod = New CReadingPeriod(Me.dtpFrom.Value, Me.dtpTo.Value)
         If (m_ReadingPeriod.NumOfDays > 365) Then
             MessageBox.Show("Impossibile selezionare un periodo maggiore di un anno!", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
