@@ -15,7 +15,6 @@ Public Class CLogManager
     Public Shared m_LogOnFile As Boolean = False 'true per test
     Public Shared m_LogOnPannel As Boolean = False 'True da abilitare
 
-    Private m_TMTCutils As New CUtils
     Private m_Caller As Form
     Private m_boCronologicLog As Boolean = True
 
@@ -221,7 +220,6 @@ Public Class CLogManager
     ''' </summary>
     Public Function TraceMRFIframe(ByVal MRFIframe() As Byte) As Boolean
         Dim logDecodeString As String = ""
-        Dim utils As New CUtils()
         Dim messaggeDetails As String
         Dim strSrc As String
         Dim strDest As String

@@ -62,7 +62,6 @@ Public Class CUtils
             For j = 0 To PacketSizeByte - 1
                 If i > dt.Rows.Count - 1 Then Exit For
                 myrow = dt.Rows(i)
-                RowOffset = 0
                 RowOffset = Convert.ToInt16(myrow("Offset").ToString, 16)
                 Format = myrow("Format").ToString
                 Position = myrow("Pos").ToString
@@ -168,23 +167,18 @@ Public Class CUtils
                     Case "FLOAT"
                         Dim FloatValue As Single
                         Dim ByteIn32(3) As Byte
-                        Dim ByteInFloat(3) As Byte
                         ' The four bytes are handed to BitConverter in packet order, so the device
                         ' must send them in the host's byte order, which is little-endian on
                         ' Windows.
-                        ByteInFloat(0) = DataPacket(j)
+                        ByteIn32(0) = DataPacket(j)
                         j = j + 1
-                        ByteInFloat(1) = DataPacket(j)
+                        ByteIn32(1) = DataPacket(j)
                         j = j + 1
-                        ByteInFloat(2) = DataPacket(j)
+                        ByteIn32(2) = DataPacket(j)
                         j = j + 1
-                        ByteInFloat(3) = DataPacket(j)
+                        ByteIn32(3) = DataPacket(j)
                         j = j + 1
 
-                        ByteIn32(0) = ByteInFloat(0)
-                        ByteIn32(1) = ByteInFloat(1)
-                        ByteIn32(2) = ByteInFloat(2)
-                        ByteIn32(3) = ByteInFloat(3)
                         FloatValue = System.BitConverter.ToSingle(ByteIn32, 0)
 
                         myrow("Value") = FloatValue.ToString
@@ -474,12 +468,10 @@ Public Class CUtils
     Public Shared Function GetInfoFromDataTable(ByVal dt As DataTable, ByVal FieldName As String, ByRef u16ReadStartAddr As UInt16, _
                                         ByRef u16ReadByteSize As UInt16, ByRef strFormat As String, ByRef strRange As String, ByRef strPos As String) As Boolean
 
-        Dim dg As New DataGridView
         Dim k As Integer
         Dim myRow As DataRow = Nothing
         Dim boFound As Boolean = False
 
-        boFound = False
         For k = 0 To dt.Rows.Count - 1
             myRow = dt.Rows.Item(k)
             If myRow.Item("Label").ToString = FieldName Then
@@ -505,8 +497,6 @@ Public Class CUtils
     ''' </summary>
     Public Shared Function MemMapPage_Load(ByVal MemMapType As Byte, ByVal filename As String, ByRef dt As DataTable, ByRef grid As DataGridView) As Boolean
 
-        Dim MainDir As String = Application.ExecutablePath
-        Dim NewDir As String = Path.GetDirectoryName(MainDir)
         Dim oleExcelConnector As OleDbConnection = New OleDbConnection
         Dim adapter As OleDbDataAdapter = New OleDbDataAdapter
         Dim ds1 As DataSet = New DataSet
@@ -556,7 +546,6 @@ Public Class CUtils
         Dim strFormat As String = ""
         Dim strRange As String = ""
         Dim strPos As String = ""
-        Dim SizeCounter As Integer = 0
         Dim SizeByte As Integer
 
         Dim nextRowIdx As Integer
@@ -578,23 +567,19 @@ Public Class CUtils
             Return False
         End If
 
-        SizeCounter = 0
         SizeByte = 0
         DataPacket = Nothing
-        i = 0
         i = StartRowIdx
 
         For j = StartRowIdx To dt.Rows.Count - 1
             If i > dt.Rows.Count - 1 Then Exit For
             If GetParamFromMemMapRow(dt, i, nextRowIdx, NotUsed, ByteSize, RowDataPacket) = False Then Return False
-            SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
             i = nextRowIdx
             If SizeByte > BlockSizeByte Then
                 Exit For
             Else
                 If IsNothing(DataPacket) Then
-                    ReDim Preserve DataPacket(RowDataPacket.GetUpperBound(0))
                     DataPacket = RowDataPacket
                 Else
                     Dim PrevSize As Integer = DataPacket.Length
@@ -624,7 +609,6 @@ Public Class CUtils
         Dim ByteSize As Integer
         Dim RowDataPacket() As Byte = Nothing
         Dim NotUsed As Integer
-        Dim SizeCounter As Integer = 0
         Dim SizeByte As Integer
         Dim StartRowIdx As Integer
         Dim nextRowIdx As Integer
@@ -634,10 +618,8 @@ Public Class CUtils
             Return False
         End If
 
-        SizeCounter = 0
         SizeByte = 0
         DataPacket = Nothing
-        i = 0
         i = StartRowIdx
 
         ' j only bounds the number of iterations. The row actually read is i, which jumps two rows
@@ -645,7 +627,6 @@ Public Class CUtils
         For j = StartRowIdx To dt.Rows.Count - 1
             If i > dt.Rows.Count - 1 Then Exit For
             If GetParamFromMemMapRow(dt, i, nextRowIdx, NotUsed, ByteSize, RowDataPacket) = False Then Return False
-            SizeCounter = SizeCounter + ByteSize
             SizeByte = SizeByte + ByteSize
             i = nextRowIdx
             If SizeByte > BlockSizeByte Then
@@ -654,13 +635,12 @@ Public Class CUtils
                 ' The first row's array becomes DataPacket directly, and later rows are appended
                 ' after it.
                 If IsNothing(DataPacket) Then
-                    ReDim Preserve DataPacket(RowDataPacket.GetUpperBound(0))
                     DataPacket = RowDataPacket
                 Else
-                    SizeCounter = DataPacket.Length
+                    Dim PrevSize As Integer = DataPacket.Length
                     ReDim Preserve DataPacket(DataPacket.Length + RowDataPacket.Length - 1)
                     For k = 0 To RowDataPacket.Length - 1
-                        DataPacket(SizeCounter + k) = RowDataPacket(k)
+                        DataPacket(PrevSize + k) = RowDataPacket(k)
                     Next
                 End If
             End If
@@ -765,7 +745,7 @@ Public Class CUtils
 
     Public Shared Function ConvertBytesToUint16(ByVal u8msb As Byte, ByVal u8lsb As Byte) As UInt16
 
-        Return Convert.ToUInt16(u8msb) * Convert.ToUInt16(256) + Convert.ToUInt16(u8lsb)
+        Return u8msb * 256US + u8lsb
     End Function
 
 
@@ -793,27 +773,20 @@ Public Class CUtils
     ''' Arguments are most significant first: 01 02 03 04 gives 0x01020304 = 16909060.
     ''' </summary>
     Public Shared Function ConvertBytesToUint32(ByVal u8msb3 As Byte, ByVal u8mid2 As Byte, ByVal u8mid1 As Byte, ByVal u8lsb As Byte) As UInt32
-        Return (Convert.ToUInt32(u8msb3) * Convert.ToUInt32(16777216) + Convert.ToUInt32(u8mid2) * Convert.ToUInt32(65536) + Convert.ToUInt32(u8mid1) * Convert.ToUInt32(256) + Convert.ToUInt32(u8lsb))
+        Return u8msb3 * 16777216UI + u8mid2 * 65536UI + u8mid1 * 256UI + u8lsb
     End Function
     ''' <summary>
     ''' Arguments are most significant first and are reordered for BitConverter, e.g. 3F 80 00 00
     ''' gives 1.0. An iDecimal of zero or less leaves the value unrounded.
     ''' </summary>
     Public Shared Function ConvertBytesToFloat(ByVal u8msb3 As Byte, ByVal u8mid2 As Byte, ByVal u8mid1 As Byte, ByVal u8lsb As Byte, Optional ByVal iDecimal As Integer = -1) As Single
-        Dim ByteInFloat(3) As Byte
         Dim ByteIn32(3) As Byte
         Dim Element As Single
 
-        ByteInFloat(0) = u8lsb
-        ByteInFloat(1) = u8mid1
-        ByteInFloat(2) = u8mid2
-        ByteInFloat(3) = u8msb3
-
-        ByteIn32(0) = ByteInFloat(0)
-        ByteIn32(1) = ByteInFloat(1)
-        ByteIn32(2) = ByteInFloat(2)
-        ByteIn32(3) = ByteInFloat(3)
-
+        ByteIn32(0) = u8lsb
+        ByteIn32(1) = u8mid1
+        ByteIn32(2) = u8mid2
+        ByteIn32(3) = u8msb3
 
         Element = BitConverter.ToSingle(ByteIn32, 0)
 
@@ -833,26 +806,20 @@ Public Class CUtils
     End Function
 
     Public Shared Function ConvertFloatToBytes(ByVal f As Single) As Byte()
-        Dim ByteIn32(3) As Byte
-
-        ByteIn32 = BitConverter.GetBytes(f)
-        Return ByteIn32
+        Return BitConverter.GetBytes(f)
     End Function
     ''' <summary>
     ''' Outputs the four bytes most significant first and returns f unchanged.
     ''' </summary>
     Public Shared Function ConvertUint32ToBytes(ByVal f As UInt32, ByRef u8msb3 As Byte, ByRef u8mid2 As Byte, _
                                                                  ByRef u8mid1 As Byte, ByRef u8lsb As Byte) As UInt32
-        Dim ByteIn32(3) As Byte
-
-        ByteIn32 = BitConverter.GetBytes(f)
+        Dim ByteIn32() As Byte = BitConverter.GetBytes(f)
         u8lsb = ByteIn32(0)
         u8mid1 = ByteIn32(1)
         u8mid2 = ByteIn32(2)
         u8msb3 = ByteIn32(3)
 
 
-        f = BitConverter.ToUInt32(ByteIn32, 0)
         Return f
     End Function
 
@@ -863,16 +830,13 @@ Public Class CUtils
     ''' </summary>
     Public Shared Function ConvertFloatToBytes(ByVal f As Single, ByRef u8msb3 As Byte, ByRef u8mid2 As Byte, _
                                                                  ByRef u8mid1 As Byte, ByRef u8lsb As Byte) As Single
-        Dim ByteIn32(3) As Byte
-
-        ByteIn32 = BitConverter.GetBytes(f)
+        Dim ByteIn32() As Byte = BitConverter.GetBytes(f)
         u8lsb = ByteIn32(0)
         u8mid1 = ByteIn32(1)
         u8mid2 = ByteIn32(2)
         u8msb3 = ByteIn32(3)
 
 
-        f = BitConverter.ToSingle(ByteIn32, 0)
         Return f
     End Function
 
@@ -1030,7 +994,7 @@ Public Class CUtils
 
         Dim ReturnStrings() As String = Nothing
 
-        If (buff.Length Mod NumOfBytesPerString) = 0 Then
+        If ReminderOfString = 0 Then
             ReDim ReturnStrings(NumOfStrings - 1)
         Else
             ReDim ReturnStrings(NumOfStrings)
@@ -1551,9 +1515,6 @@ Public Class CUtils
 
 
 
-            Dim MainDir As String = Application.ExecutablePath
-
-            Dim NewDir As String = Path.GetDirectoryName(MainDir)
             If System.IO.File.Exists(filename) = True Then
                 System.IO.File.Delete(filename)
             End If
@@ -1571,7 +1532,6 @@ Public Class CUtils
                 ' The loop leaves i at the last column index, so the last field is written without
                 ' a separator.
                 stRow = stRow & dt.Columns(i).Caption.ToString  ' ultimo caso senza separatore
-                stRow = stRow
 
                 writer.WriteLine(stRow)
 
@@ -1585,7 +1545,6 @@ Public Class CUtils
                         stRow = stRow & ";"
                     Next
                     stRow = stRow & dt.Rows(j)(i).ToString  'caso senza separatore
-                    stRow = stRow
 
                     writer.WriteLine(stRow)
                 Next
@@ -1789,8 +1748,6 @@ Public Class CUtils
         ' Accepts the sheet name with or without its trailing '$'. A missing sheet sets dt to
         ' Nothing and returns False, and exceptions show a message and also return False.
         ' useHeader sets HDR, which decides whether the first sheet row names the columns.
-        Dim MainDir As String = Application.ExecutablePath
-        Dim NewDir As String = Path.GetDirectoryName(MainDir)
         Dim oleExcelConnector As OleDbConnection = New OleDbConnection
 
         Dim ds1 As DataSet = New DataSet
@@ -1905,8 +1862,6 @@ Public Class CUtils
             Try
                 If Not Integer.TryParse(chrs(t), iDigit) Then
                     Throw New Exception("not a number")
-                Else
-                    iDigit = Integer.Parse(chrs(t))
                 End If
                 sum = sum + iDigit
             Catch ex As Exception
@@ -1921,8 +1876,6 @@ Public Class CUtils
             Try
                 If Not Integer.TryParse(chrs(t), iDigit) Then
                     Throw New Exception("not a number")
-                Else
-                    iDigit = Integer.Parse(chrs(t))
                 End If
                 sum = sum + iDigit
 
@@ -1939,8 +1892,6 @@ Public Class CUtils
 
         If Not Integer.TryParse(chrs.Last(), iDigit) Then
             Return False
-        Else
-            iDigit = Integer.Parse(chrs.Last())
         End If
         If checkDigit = iDigit Then Return True
 
@@ -1997,17 +1948,14 @@ Public Class CUtils
     ''' unparsable text returns DateTime.MinValue, which is also what Nothing means for a DateTime.
     ''' </summary>
     Public Shared Function ExtractChInstDateFromString(ByVal stTmpDate As String) As DateTime
-        Dim res As DateTime
         Dim parts() As String = stTmpDate.Split("D"c)
         If Not (parts.Length > 0 AndAlso Not String.IsNullOrEmpty(parts(0))) Then
             Return Nothing
         End If
 
         Dim parsedDate As DateTime = DateTime.MinValue
-        Dim success As Boolean = DateTime.TryParseExact(parts(0), "yyMMdd", CultureInfo.InvariantCulture, DateTimeStyles.None, parsedDate)
-
-        res = parsedDate
-        Return res
+        DateTime.TryParseExact(parts(0), "yyMMdd", CultureInfo.InvariantCulture, DateTimeStyles.None, parsedDate)
+        Return parsedDate
     End Function
 
     ''' <summary>
@@ -2309,7 +2257,7 @@ Public Class CUtils
         Dim ms As New MemoryStream()
         Using fs As FileStream = File.OpenRead(filename)
             ms.SetLength(fs.Length)
-            fs.Read(ms.GetBuffer(), 0, CInt(Fix(fs.Length)))
+            fs.Read(ms.GetBuffer(), 0, CInt(fs.Length))
         End Using
         Return ms
     End Function
