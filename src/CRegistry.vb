@@ -44,8 +44,8 @@ Public Class CRegistry
     Public Shared Sub CheckWriteAllowede()
         Try
             MsgBox("Test step1")
-            Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\" & _
-"\CurrentVersion\explorer\\VolumeCaches\\" & _
+            Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\" & _
+"CurrentVersion\explorer\VolumeCaches\" & _
 "Temporary files", True)
             MsgBox("Test step2  --setvalue: 00000002")
             key.SetValue("StateFlags37", "00000002")
